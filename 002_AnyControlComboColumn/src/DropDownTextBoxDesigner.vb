@@ -1,0 +1,10 @@
+Imports System.ComponentModel.Design
+Imports System.Design
+Imports System.Windows.Forms.Design
+
+''' <summary>
+''' Has no overrides and uses base ControlDesigner behaviour through the Designer attribute.
+''' </summary>
+Public Class DropDownTextBoxDesigner
+    Inherits ControlDesigner
+End Class

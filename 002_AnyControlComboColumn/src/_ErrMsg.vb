@@ -1,0 +1,67 @@
+Option Compare Text
+
+Module _ErrMsg
+
+  Public Sub ErrMsg(sMsg As String, Optional bShow As Boolean = False, Optional LogFileName As String = "", Optional LogOnce As Boolean = False)
+    ' Errors while logging or showing are ignored, so this sub never raises to its caller.
+    On Error Resume Next '20150807
+    Static fn As String
+    Static sl As New List(Of String)
+    LogFileName = LogFileName.Trim
+
+    ' With LogOnce, messages starting with "<" are logged every time; all others are logged only
+    ' the first time per process.
+    If Left(sMsg, 1) = "<" AndAlso LogOnce Then
+    Else
+      If sl.Contains(sMsg) Then
+        Exit Sub
+      End If
+      sl.Add(sMsg)
+    End If
+
+    Dim f = FreeFile()
+    If Not IO.Directory.Exists("C:\Temp") Then MkDir("C:\Temp")
+
+    Dim ec As String
+    If LogFileName = "" Then
+      ec = "C:\Temp\Errors.txt"
+    Else
+      ec = "C:\Temp\" & LogFileName & ".txt"
+    End If
+
+    If fn <> ec Then
+      If FileLen(fn) > 102400 Then
+        Kill(fn)
+      End If
+      FileOpen(f, fn, OpenMode.Append, OpenAccess.Write)
+      Print(f, vbCrLf & vbCrLf & "Date: " & Now.ToString("yyyy/MM/dd HH:mm:ss") & vbCrLf)
+      FileClose(f)
+      fn = ec
+    End If
+
+    f = FreeFile()
+    FileOpen(f, fn, OpenMode.Append, OpenAccess.Write)
+    Print(f, vbCrLf & vbCrLf & "Date: " & Now.ToString("yyyy/MM/dd HH:mm:ss") & vbCrLf)
+    Print(f, sMsg)
+    FileClose(f)
+
+    If bShow Then
+      On Error Resume Next
+      MsgBox(sMsg)
+    End If
+  End Sub
+
+  ''' <summary>
+  ''' Logs the message plus stack trace without showing it; Nothing is ignored.
+  ''' </summary>
+  Public Sub ErrMsg(ex As Exception)
+    If ex Is Nothing Then Exit Sub
+
+    Dim sMsg = ex.Message & vbCrLf & ex.StackTrace & vbCrLf
+    ErrMsg(sMsg)
+
+    Return
+  End Sub
+
+
+End Module
