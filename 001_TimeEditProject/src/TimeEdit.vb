@@ -69,7 +69,7 @@ Public Class TimeEdit
                 If _WorkingDayDateControl Is Nothing Then
                     Return _WorkingDayDate
                 Else
-                    Return Me(_WorkingDayDateControl)
+                    Return Me.WorkingDayDate(_WorkingDayDateControl)
                 End If
             Catch ex As Exception
                 ErrMsg(ex)
@@ -86,7 +86,7 @@ Public Class TimeEdit
     ''' <value>Control Value Property must be directly or indirectly convertible to DateTime</value>
     ''' <returns>ctl.Value as DateTime</returns>
     ''' <remarks>this Value is used to compute date only.</remarks>
-    Default Friend Property WorkingDayDate(ByVal ctl As Control) As DateTime
+    Friend Property WorkingDayDate(ByVal ctl As Control) As DateTime
         Get
             Try
                 ' The date control is read by reflection through the two configured property
@@ -178,7 +178,7 @@ Public Class TimeEdit
     Public Sub OnDateControlValueChanged() Handles _WorkingDayDateControl.TextChanged
         ' Cache the date on every text change so WorkingDayDate still has the last date if the
         ' control is later detached.
-        _WorkingDayDate = Me(_WorkingDayDateControl)
+        _WorkingDayDate = Me.WorkingDayDate(_WorkingDayDateControl)
     End Sub
     ''' <summary>Gets/Sets the name of date Control Valid property.
     ''' State checks use this boolean Value to take or not the Control state into account when accepting date. 

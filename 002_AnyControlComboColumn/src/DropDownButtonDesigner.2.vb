@@ -2,7 +2,7 @@
 ''' Returns empty action lists and verbs, so the designer shows no smart-tag panel and adds no
 ''' context-menu commands for the button.
 ''' </summary>
-Public Class DropDownButtonDesigner
+Partial Public Class DropDownButtonDesigner
     Inherits System.Windows.Forms.Design.ControlDesigner
 
     Public Overrides ReadOnly Property ActionLists As System.ComponentModel.Design.DesignerActionListCollection

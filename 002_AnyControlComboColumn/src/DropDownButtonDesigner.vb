@@ -5,6 +5,6 @@ Imports System.Windows.Forms.Design
 ''' <summary>
 ''' Has no overrides and uses base ControlDesigner behaviour through the Designer attribute.
 ''' </summary>
-Public Class DropDownButtonDesigner
+Partial Public Class DropDownButtonDesigner
     Inherits ControlDesigner
 End Class
