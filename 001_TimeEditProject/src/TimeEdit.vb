@@ -218,7 +218,7 @@ Public Class TimeEdit
                         Return sText.Substring(0, 2)
 
                     Case TimePart.Minute
-                        Return sText.Substring(2, 2)
+                        Return sText.Substring(3, 2)
 
                     Case TimePart.AMPM
 
@@ -253,7 +253,7 @@ Public Class TimeEdit
                         Mid$(sText, 1, 2) = value
 
                     Case TimePart.Minute
-                        Mid$(sText, 3, 2) = value
+                        Mid$(sText, 4, 2) = value
 
                     Case TimePart.AMPM
 
@@ -262,6 +262,8 @@ Public Class TimeEdit
                     Case Else
 
                 End Select
+                ' sText is a copy, so the changed text is written back to the control.
+                Text = sText
             Catch ex As Exception
                 ErrMsg(ex)
             End Try
@@ -1006,7 +1008,8 @@ Public Class TimeEdit
     Protected Property WindowText() As String
         Get
             Try
-
+                ' Outside Windows there is no User32.dll, and the control's own text is the window text.
+                If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Return MyBase.Text
                 ' The buffer holds 255 characters and the space padding is trimmed off; a time
                 ' string is at most 8 characters.
                 Dim tmpWindowText As String = Space(255)
@@ -1020,6 +1023,7 @@ Public Class TimeEdit
 
         End Get
         Set(ByVal value As String)
+            If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Exit Property
             Dim results As Integer = SetWindowText(Me.Handle, value)
         End Set
     End Property

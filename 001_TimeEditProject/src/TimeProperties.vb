@@ -50,7 +50,7 @@ Public Class TimeProperties : Inherits Component
                     Case TimePart.Hour
                         Return sText.Substring(0, 2)
                     Case TimePart.Minute
-                        Return sText.Substring(2, 2)
+                        Return sText.Substring(3, 2)
                     Case TimePart.AMPM
                         If Hr24 Then Return ""
                         Return sText.Substring(6, 2)
@@ -71,12 +71,14 @@ Public Class TimeProperties : Inherits Component
                     Case TimePart.Hour
                         Mid(sText, 1, 2) = sValue
                     Case TimePart.Minute
-                        Mid(sText, 3, 2) = sValue
+                        Mid(sText, 4, 2) = sValue
                     Case TimePart.AMPM
                         ' Writing an AM/PM part switches the box to 12-hour mode.
                         If Hr24 Then Hr24 = False
                         Mid(sText, 7, 2) = sValue
                 End Select
+                ' sText is a copy, so the changed text is written back to the text box.
+                Text = sText
             Catch ex As Exception
                 ErrMsg(ex)
             End Try
@@ -317,12 +319,12 @@ Public Class TimeProperties : Inherits Component
             Select Case e.KeyChar
                 ' P, L and the character ChrW(1605) switch to PM. The key itself is swallowed.
                 Case "P"c, "p"c, "L"c, "l"c, ChrW(1605)
-                    If Not Hr24 AndAlso _TextBox.Text.Contains("A") Then _TextBox.Text = _TextBox.Text.Replace("A", "P")
+                    If Not Hr24 AndAlso _TextBox.Text.Contains("A") Then Text = _TextBox.Text.Replace("A", "P")
                     e.KeyChar = "0"c
                     e.Handled = True
                 ' A, W and the character ChrW(1589) switch to AM. The key itself is swallowed.
                 Case "A"c, "a"c, "W"c, "w"c, ChrW(1589)
-                    If Not Hr24 AndAlso _TextBox.Text.Contains("P") Then _TextBox.Text = _TextBox.Text.Replace("P", "A")
+                    If Not Hr24 AndAlso _TextBox.Text.Contains("P") Then Text = _TextBox.Text.Replace("P", "A")
                     e.KeyChar = "0"c
                     e.Handled = True
                 ' A colon only moves the caret. Selection then skips past the colon to the
@@ -672,6 +674,8 @@ Public Class TimeProperties : Inherits Component
     Protected Property WindowText() As String
         Get
             Try
+                ' Outside Windows there is no User32.dll, and the text box's own text is the window text.
+                If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Return _TextBox.Text
                 ' The 255-character buffer is padded with spaces, and Trim removes the padding.
                 Dim sText As String = Space(255)
                 Dim iTextLength As Integer = GetWindowText(_TextBox.Handle, sText, 255)
@@ -684,6 +688,7 @@ Public Class TimeProperties : Inherits Component
 
         End Get
         Set(ByVal Value As String)
+            If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Exit Property
             Dim i As Integer = SetWindowText(_TextBox.Handle, Value)
         End Set
     End Property
@@ -739,7 +744,7 @@ Public Class TimeProperties : Inherits Component
         Set(ByVal value As Nullable(Of DateTime))
             Try
                 If value.HasValue Then
-                    _TextBox.Text = ToText(value.Value)
+                    Text = ToText(value.Value)
                     Exit Property
                 End If
                 _TextBox.Text = ""
