@@ -14,13 +14,6 @@ Imports System.Windows.Forms.Design
 <ComponentModel.Designer(GetType(DropDownButtonDesigner))>
 Public Class DropDownButton
 	Inherits PictureBox
-	''' <summary>
-	''' Fills the point with the cursor position in screen coordinates. OnClosing compares that
-	''' point with screen rectangles to decide whether to cancel a close.
-	''' </summary>
-	<DllImport("user32.dll", CharSet:=CharSet.Auto)>
-	Private Shared Function GetCursorPos(ByRef pnt As Point) As Integer
-	End Function
 
 	Public Event DropDownControlChanged As EventHandler
 	''' <summary>
@@ -195,8 +188,8 @@ Public Class DropDownButton
 	End Function
 	Protected Sub OnClosing(sender As Object, e As ToolStripDropDownClosingEventArgs) Handles Popup.Closing
 		Try
-			Dim p As New Point
-			GetCursorPos(p)
+			' The cursor position in screen coordinates, compared with screen rectangles below.
+			Dim p As Point = MousePosition
 			' A click on this button must not auto-close the pop-up. Otherwise OnClick would find
 			' it closed and open it again; keeping it open lets OnClick close it.
 			If e.CloseReason = ToolStripDropDownCloseReason.AppClicked AndAlso
