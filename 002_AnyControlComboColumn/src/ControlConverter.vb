@@ -151,7 +151,15 @@ Public Class ControlConverter
                 ' Gather the name and value of each property.
                 Props = TypeDescriptor.GetProperties(Component)
                 For Each prop As PropertyDescriptor In Props
-                    Dim value As Object = prop.GetValue(Component)
+                    Dim value As Object
+                    ' A property that cannot be read (some are not implemented in Mono) is
+                    ' logged and left out.
+                    Try
+                        value = prop.GetValue(Component)
+                    Catch ex As Exception
+                        _ErrMsg.ErrMsg(ex)
+                        Continue For
+                    End Try
                     If value Is Nothing Then
                         Continue For
                     End If
@@ -236,10 +244,17 @@ Public Class ControlConverter
                         If Not prop.Converter Is Nothing Then
                             ' If the property has a TypeConverter, use it to convert the value to a string.  
 
-                            sDefaultValue = CType(prop.Converter.ConvertTo( _
-                                    vValue, GetType(String)), String)
-                            sValue = CType(prop.Converter.ConvertTo( _
-                                    value, GetType(String)), String)
+                            ' The culture is given, as Mono's converters do not default it. A
+                            ' property whose converter fails is logged and left out.
+                            Try
+                                sDefaultValue = CType(prop.Converter.ConvertTo(Nothing, Globalization.CultureInfo.CurrentCulture, _
+                                        vValue, GetType(String)), String)
+                                sValue = CType(prop.Converter.ConvertTo(Nothing, Globalization.CultureInfo.CurrentCulture, _
+                                        value, GetType(String)), String)
+                            Catch ex As Exception
+                                _ErrMsg.ErrMsg(ex)
+                                Continue For
+                            End Try
                         ElseIf IsNumeric(value) Then
                             ' CDbl and CDate turn a Nothing default into 0 or the minimum date.
                             sValue = CDbl(value).ToString
@@ -334,9 +349,14 @@ Public Class ControlConverter
                             Not prop.PropertyType Is GetType(String) AndAlso _
                             Not prop.Converter Is Nothing Then
                             ' Strings go through the property's converter. String properties take
-                            ' the text as is.
-                            prop.SetValue(Component, _
-                              prop.Converter.ConvertFrom(sCollectionValue))
+                            ' the text as is. A value the converter cannot read is logged and
+                            ' skipped, so the other properties are still set.
+                            Try
+                                prop.SetValue(Component, _
+                                  prop.Converter.ConvertFrom(sCollectionValue))
+                            Catch ex As Exception
+                                _ErrMsg.ErrMsg(ex)
+                            End Try
                         Else
                             prop.SetValue(Component, sCollectionValue)
                         End If
@@ -805,9 +825,10 @@ Public Class ControlConverter
                 ElseIf GetType(TreeNodeCollection).IsAssignableFrom(Items.GetType) Then
                     Dim arr() As String
                     arr = Split(value, vbTab)
-                    Dim ttn As New TreeNodeConverter
                     Dim arr2() As TreeNode
-                    arr2 = Array.ConvertAll(Of String, TreeNode)(arr, AddressOf ttn.ConvertFrom)
+                    ' TreeNodeConverter reads no text, so each node is rebuilt from the
+                    ' "TreeNode: text" form that the getter writes.
+                    arr2 = Array.ConvertAll(Of String, TreeNode)(arr, Function(sNode) New TreeNode(If(sNode.StartsWith("TreeNode: "), sNode.Substring(10), sNode)))
                     CType(Items, TreeNodeCollection).AddRange(arr2)
                 ElseIf GetType(IList).IsAssignableFrom(Items.GetType) Then
                     CollectionString(CType(Items, IList)) = value
