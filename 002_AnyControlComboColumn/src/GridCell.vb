@@ -119,7 +119,9 @@ Public Class GridCell
     ''' </summary>
     Public Overrides Sub InitializeEditingControl(ByVal rowIndex As Integer, ByVal initialFormattedValue As Object, ByVal dataGridViewCellStyle As System.Windows.Forms.DataGridViewCellStyle)
         Try
-            MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
+            ' Mono's text box cell puts its own text box in as the grid's editing control, so
+            ' there only the EditingControl made from EditType is kept.
+            If Type.GetType("Mono.Runtime") Is Nothing Then MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
             Dim dataGridViewVDc As EditingControl = DataGridView.EditingControl
             Dim OwningColumn1 As GridColumn = OwningColumn
             ' Reading Control while it is unset triggers GridColumn's one-time message. A plain
@@ -138,9 +140,10 @@ Public Class GridCell
             ' Prepared before any value is assigned, so the value set below is the one left in the
             ' control.
             CType(dataGridViewVDc, System.Windows.Forms.IDataGridViewEditingControl).PrepareEditingControlForEdit(False)
-            ' A Nothing or DBNull value sets the HasValue property to False instead of assigning a
-            ' value. With no HasValuePropertyName, nothing is assigned.
-            If IsDBNull(v) OrElse v Is Nothing Then
+            ' A DBNull cell (whose formatted value is the style's NullValue) or a Nothing or DBNull
+            ' value sets the HasValue property to False instead of assigning a value. With no
+            ' HasValuePropertyName, nothing is assigned.
+            If IsDBNull(Value) OrElse IsDBNull(v) OrElse v Is Nothing Then
                 If Not String.IsNullOrEmpty(OwningColumn.HasValuePropertyName) Then
                     ControlConverter.PropertyValue(dataGridViewVDc.Control, OwningColumn.HasValuePropertyName, Nothing) = False
                 End If
