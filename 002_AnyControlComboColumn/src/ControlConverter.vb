@@ -349,11 +349,13 @@ Public Class ControlConverter
                             Not prop.PropertyType Is GetType(String) AndAlso _
                             Not prop.Converter Is Nothing Then
                             ' Strings go through the property's converter. String properties take
-                            ' the text as is. A value the converter cannot read is logged and
-                            ' skipped, so the other properties are still set.
+                            ' the text as is. The ";" that stood for the list separator is turned
+                            ' back, e.g. "90; 23" for a Size. A value the converter cannot read is
+                            ' logged and skipped, so the other properties are still set.
                             Try
                                 prop.SetValue(Component, _
-                                  prop.Converter.ConvertFrom(sCollectionValue))
+                                  prop.Converter.ConvertFrom(Nothing, Globalization.CultureInfo.CurrentCulture, _
+                                    Replace(CStr(sCollectionValue), ";", Globalization.CultureInfo.CurrentCulture.TextInfo.ListSeparator)))
                             Catch ex As Exception
                                 _ErrMsg.ErrMsg(ex)
                             End Try
