@@ -231,6 +231,10 @@ Public Class EditingControl
                     End If
                 End If
 
+                ' The grid's null text "" leaves a value property other than Text alone (Mono's grid
+                ' hands it in again after InitializeEditingControl).
+                If ValuePropertyName <> "Text" AndAlso "".Equals(value) Then Exit Property
+
                 '------------------------------------
                 ' Text is the value property: set the text and exit
                 '------------------------------------

@@ -55,6 +55,7 @@ Public Class GridTests
             Assert.Equal(42, CInt(grid(0, 0).Value))
 
             Dim time = Assert.IsType(Of TimeEdit)(EditCell(grid, 1, 0).Control)
+            Assert.Equal("", time.Text)
             time.Select(0, 1)
             Type(time, "0930p")
             Assert.True(grid.EndEdit())
