@@ -38,7 +38,10 @@ Public Class ExampleForm
         Dim cells As New DataGridView With {.Location = New Point(10, 110), .Size = New Size(570, 120)}
         cells.Columns.Add(New GridColumn With {.HeaderText = "Date", .ValuePropertyName = "Value", .HasValuePropertyName = "Checked",
                                                .Control = New DateTimePicker With {.ShowCheckBox = True}})
-        cells.Columns.Add(New TGridColumn(Of NumericUpDown) With {.HeaderText = "Count", .ValuePropertyName = "Value"})
+        ' The count column's control is right-to-left, so its cells are drawn right-to-left.
+        Dim counts As New TGridColumn(Of NumericUpDown) With {.HeaderText = "Count", .ValuePropertyName = "Value"}
+        counts.Control.RightToLeft = RightToLeft.Yes
+        cells.Columns.Add(counts)
         cells.Columns.Add(New GridColumn With {.HeaderText = "Time", .ValuePropertyName = "Value", .Control = New TimeEdit})
         cells.Rows.Add(#3/5/2024#, 3, "09:30")
         cells.Rows.Add(DBNull.Value, 7, DBNull.Value)
