@@ -30,7 +30,7 @@ Public Class TimeConverter
             If destinationType Is GetType(String) Then
                 If Not IsDate(value) Then
                     If Not value Is Nothing AndAlso value.ToString <> "" Then
-                        MsgBox(value)
+                        ErrMsg(value.ToString)
                     End If
                     Return ""
                 End If
@@ -69,8 +69,8 @@ Public Class TimeConverter
             If IsNumeric(value) Then
                 Dim dbl As Double
                 dbl = CDbl(value)
-                If dbl > 100 Then
-                    ' Above 100, the last two digits are minutes: 930 becomes 9 + 30/60 = 9.5
+                If dbl >= 100 Then
+                    ' From 100 up, the last two digits are minutes: 930 becomes 9 + 30/60 = 9.5
                     ' hours, so 09:30.
                     dbl = Int(dbl / 100) + (dbl Mod 100) / 60
                 End If
@@ -103,10 +103,10 @@ Public Class TimeConverter
                 End If
 
 
-                txt = Regex.Replace(txt, "^\s*(?<h>\d{1,2})\D*(?<AMPM>:[^\s\d]*)?\s*$", "$1:00 $2")
-                txt = Regex.Replace(txt, "^\s*(?<h>\d)\D*(?<m>\d{1,2})\s*(?<AMPM>:[^\s\d]*)?\s*$", "0$1:$2 $3")
-                txt = Regex.Replace(txt, "^\s*(?<h>\d{1,2})\D*(?<m>\d)\s*(?<AMPM>:[^\s\d]*)?\s*$", "$1:0$2 $3")
-                txt = Regex.Replace(txt, "^\s*(?<h>\d{1,2})\D*(?<m>\d{1,2})\s*(?<AMPM>:[^\s\d]*)?\s*$", "$1:$2 $3")
+                txt = Regex.Replace(txt, "^\s*(?<h>\d{1,2})\D*?(?<AMPM>[^:\s\d]*)?\s*$", "$1:00 $2")
+                txt = Regex.Replace(txt, "^\s*(?<h>\d)\D*(?<m>\d{1,2})\s*(?<AMPM>[^:\s\d]*)?\s*$", "0$1:$2 $3")
+                txt = Regex.Replace(txt, "^\s*(?<h>\d{1,2})\D*(?<m>\d)\s*(?<AMPM>[^:\s\d]*)?\s*$", "$1:0$2 $3")
+                txt = Regex.Replace(txt, "^\s*(?<h>\d{1,2})\D*(?<m>\d{1,2})\s*(?<AMPM>[^:\s\d]*)?\s*$", "$1:$2 $3")
                 txt = txt.Trim
 
                 ' A final digit means no AM/PM text remains, so the current culture's parsing is

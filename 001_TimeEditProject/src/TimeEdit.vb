@@ -126,7 +126,8 @@ Public Class TimeEdit
         Set(ByVal value As DateTime)
             Try
 
-                If (ctl Is Nothing) Then Return
+                ' Without a date control the date is kept in the cache that WorkingDayDate returns.
+                If (ctl Is Nothing) Then _WorkingDayDate = value : Return
 
 
                 Dim prop As PropertyInfo = ctl.GetType().GetProperty(DateControlValueProperty)
@@ -665,6 +666,8 @@ Public Class TimeEdit
     End Sub
     Protected Overrides Sub OnKeyPress(ByVal e As System.Windows.Forms.KeyPressEventArgs)
         Try
+            ' KeyPress subscribers see the key first.
+            MyBase.OnKeyPress(e)
             ' An empty box gets the default time so there is a character to overwrite.
             If String.IsNullOrEmpty(MyBase.Text) Then
                 Me.Text = DefaultValue
@@ -1172,9 +1175,8 @@ Public Class TimeEdit
                         If .Date >= #1/2/0001# Then
 
                             If TimeOnly(value.Value) < _WorkingDayEndTime Then
-                                ' With no date control attached the indexer setter returns at
-                                ' once, so the date part is dropped and the getter keeps using the
-                                ' cached working date.
+                                ' With no date control attached the date goes to the cached
+                                ' working date.
                                 Me.WorkingDayDate(_WorkingDayDateControl) = value.Value.Date.AddDays(-1)
                             Else
                                 Me.WorkingDayDate(_WorkingDayDateControl) = value.Value.Date

@@ -8,7 +8,7 @@ Module TimeModule
     <DllImport("User32.dll", EntryPoint:="SetWindowText", CharSet:=CharSet.Auto)> Public Function SetWindowText(ByVal hWnd As IntPtr, ByVal text As String) As Integer
     End Function
 
-    <DllImport("User32.dll", EntryPoint:="GetWindowText", CharSet:=CharSet.Auto)> Public Function GetWindowText(ByVal hWnd As IntPtr, ByVal lpString As String, ByVal cch As Integer) As Integer
+    <DllImport("User32.dll", EntryPoint:="GetWindowText", CharSet:=CharSet.Auto)> Public Function GetWindowText(ByVal hWnd As IntPtr, <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpString As String, ByVal cch As Integer) As Integer
     End Function
 
 End Module

@@ -271,13 +271,13 @@ Public Class TimeProperties : Inherits Component
                             Else
                                 ' In 24-hour mode a leading 2 needs units of 0-3, so "09" becomes
                                 ' "03" before the 2 is written, giving "23".
-                                If _TextBox.Text(1) > "3"c Then Mid(_TextBox.Text, 2, 1) = "3"
+                                If _TextBox.Text(1) > "3"c Then Mid(Text, 2, 1) = "3"
                             End If
                         Case "1"c
                             ' In 12-hour mode a leading 1 needs units of 0-2, so "05" becomes "02"
                             ' before the 1 is written, giving "12".
                             If Not Hr24 AndAlso _TextBox.Text(1) > "2"c Then
-                                Mid(_TextBox.Text, 2, 1) = "2"
+                                Mid(Text, 2, 1) = "2"
                             End If
                     End Select
                 ' On the units digit, a typed digit that would make the hour 24-29, or 13-19 in
@@ -932,9 +932,9 @@ Public Class TimeProperties : Inherits Component
         End Get
         Set(ByVal Value As Date)
             Try
-                ' Without a linked control the setter does nothing. The cached _WorkingDayDate
-                ' changes only through the control's TextChanged event.
-                If ctl Is Nothing Then Exit Property
+                ' Without a linked control the date is kept in _WorkingDayDate, which the getter
+                ' then returns. With one, the cache follows the control's TextChanged event.
+                If ctl Is Nothing Then _WorkingDayDate = Value : Exit Property
                 Dim p As Reflection.PropertyInfo
                 Dim PropInfoHasValue As Reflection.PropertyInfo
                 p = ctl.GetType.GetProperty(DateControlValueProperty)

@@ -38,10 +38,10 @@ Module _ErrMsg
 
         If LogFileFullName <> newLogFileFullName Then
             ' Past 100 KB (102400 bytes) the file is deleted, not trimmed.
-            If FileLen(LogFileFullName) > 102400 Then
-                Kill(LogFileFullName)
+            If FileLen(newLogFileFullName) > 102400 Then
+                Kill(newLogFileFullName)
             End If
-            FileOpen(f, LogFileFullName, OpenMode.Append, OpenAccess.Write)
+            FileOpen(f, newLogFileFullName, OpenMode.Append, OpenAccess.Write)
             Print(f, vbCrLf & vbCrLf & "Date: " & Now.ToString("yyyy/MM/dd HH:mm:ss") & vbCrLf)
             FileClose(f)
             LogFileFullName = newLogFileFullName

@@ -31,6 +31,12 @@ Public Class HostTests
             Assert.Equal("09:30", ShownText(endTime))
             EnterText(endTime, "2530")
             Assert.Equal("01:30", ShownText(endTime))
+            EnterText(endTime, "9P")
+            Assert.Equal("21:00", ShownText(endTime))
+            EnterText(endTime, "930P")
+            Assert.Equal("21:30", ShownText(endTime))
+            EnterText(endTime, "100")
+            Assert.Equal("01:00", ShownText(endTime))
             EnterText(endTime, "9:30 PM")
             Assert.Equal("21:30", ShownText(endTime))
 

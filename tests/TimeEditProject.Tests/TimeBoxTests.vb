@@ -44,6 +44,16 @@ Public Class TimeBoxTests
             box.Select(0, 1)
             box.SelectedText = "x"
             Assert.Equal("07:08 AM", box.Text)
+
+            box.Select(0, 1)
+            Type(box, "1")
+            Assert.Equal("12:08 AM", box.Text)
+
+            time.Hr24 = True
+            time.RawText = "09:30"
+            box.Select(0, 1)
+            Type(box, "2")
+            Assert.Equal("23:30", box.Text)
         End Using
     End Sub
 
@@ -178,6 +188,10 @@ Public Class TimeBoxTests
 
             picker.Checked = False
             Assert.Equal(New Date(1, 1, 2, 1, 0, 0), time.NullableDateAndTime)
+
+            time.WorkingDayDateControl = Nothing
+            time.NullableDateAndTime = #6/12/2024 1:00:00 AM#
+            Assert.Equal(#6/12/2024 1:00:00 AM#, time.NullableDateAndTime)
         End Using
     End Sub
 
