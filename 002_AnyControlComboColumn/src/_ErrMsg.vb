@@ -30,10 +30,10 @@ Module _ErrMsg
     End If
 
     If fn <> ec Then
-      If FileLen(fn) > 102400 Then
-        Kill(fn)
+      If FileLen(ec) > 102400 Then
+        Kill(ec)
       End If
-      FileOpen(f, fn, OpenMode.Append, OpenAccess.Write)
+      FileOpen(f, ec, OpenMode.Append, OpenAccess.Write)
       Print(f, vbCrLf & vbCrLf & "Date: " & Now.ToString("yyyy/MM/dd HH:mm:ss") & vbCrLf)
       FileClose(f)
       fn = ec
