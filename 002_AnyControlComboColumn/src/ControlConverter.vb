@@ -138,8 +138,8 @@ Public Class ControlConverter
                     ' Strips the assembly's simple name from the full type name. For example,
                     ' "System.Windows.Forms.TextBox" in "System.Windows.Forms, Version=..."
                     ' becomes "TextBox". CreateInstance adds the prefix back for names without a
-                    ' dot.
-                    sPropertyType = sPropertyType.Replace( _
+                    ' dot. A type in a namespace below that keeps its full name.
+                    If Component.GetType.Namespace = sAssemblyName.Substring(0, sAssemblyName.IndexOf(","c)) Then sPropertyType = sPropertyType.Replace( _
                         sAssemblyName.Substring(0, sAssemblyName.IndexOf(","c)) & ".", "")
                     PropertyValues.Add(c_TypeName, sPropertyType)
                     ' The assembly is stored only for types outside Windows Forms. Readers fall
@@ -333,6 +333,13 @@ Public Class ControlConverter
                     sCollectionValue = PropertyValues.Item(sPropertyName)
                     Dim prop As PropertyDescriptor
                     prop = Props.Find(CType(sPropertyName, String), True)
+                    ' A "Parent.Child" key, as CollectionString writes a nested value, sets the
+                    ' child on the object that the parent property holds.
+                    If prop Is Nothing AndAlso CStr(sPropertyName).Contains(".") Then
+                        Dim sNames() As String = Split(CStr(sPropertyName), ".", 2)
+                        PropertyValue(PropertyValue(Component, sNames(0))) = New Dictionary(Of String, String) From {{sNames(1), CStr(sCollectionValue)}}
+                        Continue For
+                    End If
                     If Not prop Is Nothing Then
                         If sCollectionValue Is Nothing Then
                             'do nothing
@@ -360,7 +367,14 @@ Public Class ControlConverter
                                 _ErrMsg.ErrMsg(ex)
                             End Try
                         Else
-                            prop.SetValue(Component, sCollectionValue)
+                            ' Text read by ConvertFrom gets back the commas that CollectionString
+                            ' wrote as ";". A value that cannot be set is logged and skipped.
+                            If TypeOf PropertyValues Is Dictionary(Of String, String) Then sCollectionValue = Replace(CStr(sCollectionValue), ";", ",")
+                            Try
+                                prop.SetValue(Component, sCollectionValue)
+                            Catch ex As Exception
+                                _ErrMsg.ErrMsg(ex)
+                            End Try
                         End If
                     End If
                 Next
@@ -397,7 +411,7 @@ Public Class ControlConverter
                 ' A name without a dot gets the assembly's simple name as its namespace, e.g.
                 ' "TextBox" becomes "System.Windows.Forms.TextBox". A name with a dot is taken as
                 ' already full.
-                TypeName = AssemblyName.Substring(0, AssemblyName.IndexOf(","c)) & "." & TypeName
+                TypeName = Split(AssemblyName, ",")(0) & "." & TypeName
             End If
             Dim Asm As System.Reflection.Assembly
             Asm = System.Reflection.Assembly.Load(AssemblyName)
@@ -560,8 +574,10 @@ Public Class ControlConverter
                         Continue For
                     End If
                     If GetType(IDictionary).IsAssignableFrom(oProperty.GetType) Then
-                        sValue &= CType(o, String) & ":" & _
-                            CollectionString(CType(oProperty, Dictionary(Of String, Object)))
+                        ' Each child of a nested value is written as "Parent.Child:Value", so its
+                        ' commas stay between properties.
+                        sValue &= Mid(Replace(CollectionString(CType(oProperty, Dictionary(Of String, Object))), _
+                            ",", "," & CType(o, String) & "."), 2)
                     Else
                         ' Commas inside a value become ";" because "," separates properties in the
                         ' line. Collection text already uses ";" between items.
@@ -723,7 +739,7 @@ Public Class ControlConverter
                         Dim oListbox As ListBox = CType(Component, ListBox)
                         Dim i As Integer
                         For i = 0 To oListbox.Items.Count - 1
-                            If Array.BinarySearch(sArray, oListbox.Items(i).ToString) > -1 Then
+                            If Array.IndexOf(sArray, oListbox.Items(i).ToString) > -1 Then
                                 oListbox.SetSelected(i, True)
                             Else
                                 oListbox.SetSelected(i, False)
@@ -742,7 +758,7 @@ Public Class ControlConverter
                         Dim oListbox As ListBox = CType(Component, ListBox)
                         Dim i As Integer
                         For i = 0 To oListbox.Items.Count - 1
-                            If Array.BinarySearch(sArraybyint, CType(i, String)) > -1 Then
+                            If Array.IndexOf(sArraybyint, CType(i, String)) > -1 Then
                                 oListbox.SetSelected(i, True)
                             Else
                                 oListbox.SetSelected(i, False)
@@ -760,7 +776,7 @@ Public Class ControlConverter
                         Dim oListbox As CheckedListBox = CType(Component, CheckedListBox)
                         Dim i As Integer
                         For i = 0 To oListbox.Items.Count - 1
-                            If Array.BinarySearch(sArray, oListbox.Items(i).ToString) > -1 Then
+                            If Array.IndexOf(sArray, oListbox.Items(i).ToString) > -1 Then
                                 oListbox.SetItemChecked(i, True)
                             Else
                                 oListbox.SetItemChecked(i, False)
@@ -779,7 +795,7 @@ Public Class ControlConverter
                         Dim oListbox As CheckedListBox = CType(Component, CheckedListBox)
                         Dim i As Integer
                         For i = 0 To oListbox.Items.Count - 1
-                            If Array.BinarySearch(sArraybyint, CType(i, String)) > -1 Then
+                            If Array.IndexOf(sArraybyint, CType(i, String)) > -1 Then
                                 oListbox.SetItemChecked(i, True)
                             Else
                                 oListbox.SetItemChecked(i, False)

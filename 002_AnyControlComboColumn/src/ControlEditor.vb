@@ -81,7 +81,7 @@ Friend Class ControlEditor
                 If iType.IsPublic AndAlso GetType(System.Windows.Forms.Control).IsAssignableFrom(iType) _
                         AndAlso iType.IsVisible AndAlso Not GetType(System.Windows.Forms.ToolStripItem).IsAssignableFrom(iType) _
                         AndAlso Not GetType(System.Windows.Forms.ToolStrip).IsAssignableFrom(iType) _
-                        AndAlso Not iType.IsAbstract AndAlso Not GetType(System.Windows.Forms.Form).IsAssignableFrom(iType) AndAlso Not iType.GetCustomAttributes(GetType(System.ComponentModel.ToolboxItemAttribute), True) Is Nothing Then
+                        AndAlso Not iType.IsAbstract AndAlso Not GetType(System.Windows.Forms.Form).IsAssignableFrom(iType) AndAlso Array.IndexOf(iType.GetCustomAttributes(GetType(System.ComponentModel.ToolboxItemAttribute), True), System.ComponentModel.ToolboxItemAttribute.None) < 0 Then
                     ' Container types are created here and kept only if the new instance already
                     ' holds child controls.
                     If GetType(System.ComponentModel.IContainer).IsAssignableFrom(iType) Then
@@ -100,12 +100,13 @@ Friend Class ControlEditor
                     If add Then
 
                         ' Standard controls are listed by bare name, others as
-                        ' "Name@AssemblyFullName". This is the text later given to
+                        ' "Name@AssemblyFullName", with the full name for a type outside the
+                        ' namespace named after its assembly. This is the text later given to
                         ' ControlConverter.ConvertFrom.
                         If vAssembly.FullName.StartsWith("System.Windows.Forms") Then
                             lista.Add(iType.Name)
                         Else
-                            lista.Add(iType.Name + "@" + vAssembly.FullName)
+                            lista.Add(If(iType.Namespace = vAssembly.GetName.Name, iType.Name, iType.FullName) + "@" + vAssembly.FullName)
                         End If
                     End If
                 End If
@@ -150,6 +151,7 @@ Friend Class ControlEditor
 
             Dim ctlcnv As New ControlConverter
             Dim ctl = ctlcnv.ConvertFrom(MyDropDown.Text)
+            MyDropDown.Dispose()
             ' A failed conversion keeps the previous value.
             If ctl Is Nothing Then Return value
             Return ctl

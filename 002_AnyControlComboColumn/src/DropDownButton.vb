@@ -110,6 +110,7 @@ Public Class DropDownButton
 				' Called with Nothing arguments to clear the dropped-down flag and focus the
 				' display area. It copies the control's value into the display area again.
 				OnClosed(Nothing, Nothing)
+				RaiseEvent DropDownControlChanged(Me, EventArgs.Empty)
 			Catch ex As Exception
 				ErrMsg(ex)
 			End Try
@@ -440,9 +441,10 @@ Public Class DropDownButton
 		Try
 			' OnClosing cancels Close() when the cursor is over the control and DropDownAllowFocus
 			' is on, so a second close with ItemClicked follows, which OnClosing never cancels.
-			' Items(0) exists only after a DropDownControl has been set; otherwise the lookup
-			' throws into the Catch.
+			' Items(0) exists only after a DropDownControl has been set; before that there is
+			' nothing more to close.
 			Me.Popup.Close()
+			If Popup.Items.Count = 0 Then Return
 			Dim b As Boolean = Popup.Items(0).Visible
 			If b Then Popup.Close(ToolStripDropDownCloseReason.ItemClicked)
 			b = Popup.Items(0).Visible

@@ -255,7 +255,7 @@ Public Class EditingControl
 
                 '--------------------------------------
                 ' Get a converter to/from the control (passing it by the TPropertyDescriptor.Converter)
-                If (value IsNot Nothing) AndAlso (value.GetType Is GetType(String)) AndAlso (controlValueProp.Converter IsNot Nothing) Then
+                If (value IsNot Nothing) AndAlso (value.GetType Is GetType(String)) AndAlso (controlValueProp IsNot Nothing) AndAlso (controlValueProp.Converter IsNot Nothing) Then
                     ' Only string input is converted, e.g. "12" to Int32 for a numeric Value
                     ' property. Other types go to SetValue unchanged, so they must already match
                     ' the property type.

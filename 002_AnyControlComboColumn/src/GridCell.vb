@@ -39,9 +39,9 @@ Public Class GridCell
             Static lfStyle As New StringFormat(StringFormatFlags.DirectionRightToLeft)
             Static rfStyle As New StringFormat()
 
-            ' A Static local in an instance method is kept per cell. It is computed on that cell's
-            ' first paint and never recomputed afterwards.
-            Static frl As Windows.Forms.RightToLeft = RightToLeft()
+            ' Computed on every paint, so a later change of the control's or the grid's direction
+            ' shows.
+            Dim frl As Windows.Forms.RightToLeft = RightToLeft()
             If (frl = System.Windows.Forms.RightToLeft.Inherit) Then
                 MyBase.Paint(graphics, clipBounds, cellBounds, _
             rowIndex, cellState, value, s, _
@@ -54,12 +54,15 @@ Public Class GridCell
             ' style, grid default style, grid ForeColor, then Black. Transparent black also has
             ' ToArgb 0 and falls through.
             If d.Color = Nothing Then
+                d.Dispose()
                 d = New SolidBrush(DataGridView.DefaultCellStyle.ForeColor)
             End If
             If d.Color.ToArgb = 0 Then
+                d.Dispose()
                 d = New SolidBrush(DataGridView.ForeColor)
             End If
             If d.Color.ToArgb = 0 Then
+                d.Dispose()
                 d = New SolidBrush(Color.Black)
             End If
 
@@ -94,6 +97,7 @@ Public Class GridCell
                 Case Windows.Forms.RightToLeft.Yes
                     graphics.DrawString(s, f, d, r, lfStyle)
             End Select
+            d.Dispose()
         Catch ex As Exception
             ErrMsg(ex)
         End Try

@@ -9,12 +9,15 @@ Public Class ConverterTests
     <Fact>
     Public Sub ConvertToAndFrom_RoundTripsAControl()
         Dim converter As New ControlConverter
-        Dim original As New Button With {.Text = "OK", .Width = 90}
+        Dim original As New Button With {.Text = "OK, go", .Width = 90}
+        original.FlatAppearance.BorderSize = 3
         Dim text = CStr(converter.ConvertTo(original, GetType(String)))
         Assert.StartsWith("Button@@", text)
         Dim rebuilt = Assert.IsType(Of Button)(converter.ConvertFrom(text))
-        Assert.Equal("OK", rebuilt.Text)
+        Assert.Equal("OK, go", rebuilt.Text)
         Assert.Equal(original.Size, rebuilt.Size)
+        Assert.Equal(3, rebuilt.FlatAppearance.BorderSize)
+        Assert.IsType(Of Nested.NestedBox)(converter.ConvertFrom(converter.ConvertTo(New Nested.NestedBox, GetType(String))))
 
         Dim typed = Assert.IsType(Of Button)(converter.ConvertFrom("Button@@Text:Hi,Width:70"))
         Assert.Equal("Hi", typed.Text)
@@ -65,3 +68,10 @@ Public Class ConverterTests
     End Sub
 
 End Class
+
+Namespace Nested
+    ''' <summary>A control in a namespace below its assembly's simple name.</summary>
+    Public Class NestedBox
+        Inherits TextBox
+    End Class
+End Namespace
