@@ -137,7 +137,7 @@ Public Class TimeConverter
 
             End If
 
-            If Not Result.HasValue OrElse Not Result.HasValue Then
+            If Not Result.HasValue Then
                 Return Nothing
 
             ElseIf Me.IncludeDateInValueSet Then

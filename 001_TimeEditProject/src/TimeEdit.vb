@@ -365,29 +365,6 @@ Public Class TimeEdit
 
     End Sub
 #Region "Working"
-    ''' <summary>locate start of a time part of TimeEdit default to TextBox.SelectionStart .</summary>
-    ''' <param name="SelectionStart">first index of selection to check for time part.</param>
-    ''' <returns>Integer value as first index of selected time part.</returns>
-    ''' <remarks>Check the [HH:#MM <AM|PM>] Using the Return Value of PartName() As TimePart Method, to find out the selected part without the need to enter specific start.</remarks>
-    Private Function SelectedPartValueStart(ByVal SelectionStart As Integer, Optional ByVal sTime As String = "-") As Integer
-        Try
-            If String.IsNullOrEmpty(sTime) Then Return -1
-            If sTime = "-" Then sTime = Me.Text
-            Select Case Me.SelectionStart
-                Case Is < 2
-                    Return 0
-                Case Is < 5
-
-                    Return 2
-                Case Else
-
-                    Return 5
-            End Select
-        Catch ex As Exception
-            ErrMsg(ex)
-            Return -1
-        End Try
-    End Function
     ''' <summary>
     ''' Check if given text match the time pattern using System.Text.RegularExpretions.Regex.
     ''' </summary>
@@ -516,7 +493,6 @@ Public Class TimeEdit
             ' instance in a Static local.
             If Not String.IsNullOrEmpty(MyBase.Text) AndAlso TimeRegex() IsNot Nothing AndAlso Not TimeRegex().IsMatch(MyBase.Text) Then
 
-                Dim rawD As String = MyBase.Text
                 Me.Text = _PrevTxt
             Else
                 _PrevTxt = Me.Text
@@ -709,8 +685,7 @@ Public Class TimeEdit
             Try
                 If String.IsNullOrEmpty(MyBase.Text) Then Return ""
                 ' Returned in 24-hour form whatever Hr24 is, so it round-trips through the setter.
-                Dim Date0 As DateTime = NullableTime.Value
-                Return Date0.ToString("HH:mm")
+                Return NullableTime.Value.ToString("HH:mm")
             Catch ex As Exception
                 ErrMsg(ex)
                 Return ""
@@ -822,9 +797,6 @@ Public Class TimeEdit
     Public Overridable Sub UpDown(ByVal Increament As Integer)
         Try
             Dim vPName As TimePart = PartName()
-            Dim iMinField As Integer
-
-            iMinField = SelectedPartValueStart(Me.SelectionStart)
 
             ' On an empty box the first step only fills in the default time.
             If Text = "" Then
@@ -838,8 +810,7 @@ Public Class TimeEdit
 
                             oldtime = NullableTime
                             If Not oldtime.HasValue Then oldtime = Date.MinValue
-                            Dim _5Mins As Integer = 5
-                            Dim resetmin As Integer = _5Mins - oldtime.Value.Minute Mod 5
+                            Dim resetmin As Integer = 5 - oldtime.Value.Minute Mod 5
 
                             ' Stepping up reaches the next multiple of five, and stepping down
                             ' moves by that same amount: 10:32 goes up to 10:35, and 10:30 moves
@@ -881,7 +852,7 @@ Public Class TimeEdit
 
     Private Sub OnEditMouseWheel(ByVal sender As Object, ByVal e As MouseEventArgs) Handles Me.MouseWheel
         ' Math.Sign turns a wheel notch of any delta into a single step.
-        UpDown(Math.Sign(CType(e, System.Windows.Forms.MouseEventArgs).Delta))
+        UpDown(Math.Sign(e.Delta))
 
     End Sub
 #End Region
@@ -1003,9 +974,6 @@ Public Class TimeEdit
 
 
 #End Region
-#Region "Enumerations"
-
-#End Region
 
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden), BrowsableAttribute(False)> _
     Protected Property WindowText() As String
@@ -1016,9 +984,8 @@ Public Class TimeEdit
                 ' The buffer holds 255 characters and the space padding is trimmed off; a time
                 ' string is at most 8 characters.
                 Dim tmpWindowText As String = Space(255)
-                Dim tmpWindowTextLength As Integer = GetWindowText(Me.Handle, tmpWindowText, 255)
-                tmpWindowText = tmpWindowText.Trim
-                Return tmpWindowText
+                GetWindowText(Me.Handle, tmpWindowText, 255)
+                Return tmpWindowText.Trim
             Catch ex As Exception
                 ErrMsg(ex)
                 Return ""
@@ -1027,7 +994,7 @@ Public Class TimeEdit
         End Get
         Set(ByVal value As String)
             If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Exit Property
-            Dim results As Integer = SetWindowText(Me.Handle, value)
+            SetWindowText(Me.Handle, value)
         End Set
     End Property
 
@@ -1146,7 +1113,7 @@ Public Class TimeEdit
                 If String.IsNullOrEmpty(Me.Text) Then
                     Return Nothing
                 End If
-                Dim _NullableTime As DateTime = (NullableTime.Value)
+                Dim _NullableTime As DateTime = NullableTime.Value
                 ' The time carries the date 0001-01-01, so its ticks are the time of day and it
                 ' compares directly with WorkingDayEndTime. Times before the end time belong to
                 ' the next calendar day. With an end time of 02:00 and working date D, 01:30 gives

@@ -141,28 +141,6 @@ Public Class TimeProperties : Inherits Component
         End Try
     End Sub
 
-    ''' <summary>
-    ''' This maps the caret to the start of its part. Positions 0-1 give 0, 2-4 give 2, and 5 or
-    ''' more give 5.
-    ''' </summary>
-    Private Function SelectedPartValueStart(ByVal SelectionStart As Integer, Optional ByVal sTime As String = "-") As Integer
-        Try
-            If String.IsNullOrEmpty(sTime) Then Return -1
-            If sTime = "-" Then sTime = _TextBox.Text
-            Select Case _TextBox.SelectionStart
-                Case Is < 2
-                    Return 0
-                Case Is < 5
-                    Return 2
-                Case Else
-                    Return 5
-            End Select
-        Catch ex As Exception
-            ErrMsg(ex)
-            Return -1
-        End Try
-    End Function
-
     Public Function IsMatch(ByVal Match As Match) As Boolean
         Try
             If TimeRegex() Is Nothing Then Return True
@@ -241,7 +219,6 @@ Public Class TimeProperties : Inherits Component
             ' Any text that does not fit the pattern is reverted to the last accepted text. Empty
             ' text is always accepted.
             If Not String.IsNullOrEmpty(_TextBox.Text) AndAlso TimeRegex() IsNot Nothing AndAlso Not TimeRegex().IsMatch(_TextBox.Text) Then
-                Dim sValue As String = _TextBox.Text
                 _TextBox.Text = sCurrentText
                 Exit Sub
             End If
@@ -415,8 +392,7 @@ Public Class TimeProperties : Inherits Component
             Try
                 If String.IsNullOrEmpty(_TextBox.Text) Then Return ""
                 ' The getter always returns 24-hour "HH:mm", whatever Hr24 is set to.
-                Dim dTime As DateTime = NullableTime.Value
-                Return dTime.ToString("HH:mm")
+                Return NullableTime.Value.ToString("HH:mm")
             Catch ex As Exception
                 ErrMsg(ex)
                 Return ""
@@ -459,21 +435,21 @@ Public Class TimeProperties : Inherits Component
         Set(ByVal value As String)
             ' The static flag blocks re-entry while the text box raises change events during the
             ' assignment below.
-            Static SetterHasGuard As Boolean
+            Static IsUpdating As Boolean
             Try
-                If SetterHasGuard Then Exit Property
-                SetterHasGuard = True
+                If IsUpdating Then Exit Property
+                IsUpdating = True
                 If value Is Nothing Then value = ""
                 If String.IsNullOrEmpty(value) Then
                     _TextBox.Text = ""
-                    SetterHasGuard = False
+                    IsUpdating = False
                     Exit Property
                 End If
                 Dim dValue As Date
                 ' Text that does not parse in the current format is ignored, and the box keeps its
                 ' old text.
                 If Not Date.TryParseExact(value, Format, FormatProvider, System.Globalization.DateTimeStyles.AllowWhiteSpaces, dValue) Then
-                    SetterHasGuard = False
+                    IsUpdating = False
                     Exit Property
                 End If
 
@@ -502,7 +478,7 @@ Public Class TimeProperties : Inherits Component
             Catch ex As Exception
                 ErrMsg(ex)
             End Try
-            SetterHasGuard = False
+            IsUpdating = False
         End Set
     End Property
 
@@ -520,9 +496,7 @@ Public Class TimeProperties : Inherits Component
 
         Try
             Dim tpPartName As TimePart = PartName()
-
-            Dim iSelectionStart As Integer = SelectedPartValueStart(_TextBox.SelectionStart, "-")
-            Dim iDefect As Integer
+            Dim iMinutesToNextFive As Integer
             ' On an empty box the first step only fills in the default time and does not change
             ' it.
             If _TextBox.Text = "" Then
@@ -537,11 +511,11 @@ Public Class TimeProperties : Inherits Component
                         ' This steps to the next multiple of five when going up. 10:07 goes to
                         ' 10:10 and 10:10 goes to 10:15, but going down subtracts the same amount,
                         ' so 10:07 goes to 10:04.
-                        iDefect = 5 - (nt.Value.Minute Mod 5)
+                        iMinutesToNextFive = 5 - (nt.Value.Minute Mod 5)
                         ' Adding one day first keeps the result above DateTime.MinValue when
                         ' stepping back from 00:0x. The extra day is dropped because only the time
                         ' is shown.
-                        NullableTime = NullableTime.Value.AddMinutes(1440 + (Increament * iDefect))
+                        NullableTime = NullableTime.Value.AddMinutes(1440 + (Increament * iMinutesToNextFive))
                     Case TimePart.Hour
                         ' The same one-day offset lets 00:xx step down to 23:xx without going
                         ' below DateTime.MinValue.
@@ -678,9 +652,8 @@ Public Class TimeProperties : Inherits Component
                 If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Return _TextBox.Text
                 ' The 255-character buffer is padded with spaces, and Trim removes the padding.
                 Dim sText As String = Space(255)
-                Dim iTextLength As Integer = GetWindowText(_TextBox.Handle, sText, 255)
-                Dim sTemp As String = sText.Trim
-                Return sTemp
+                GetWindowText(_TextBox.Handle, sText, 255)
+                Return sText.Trim
             Catch ex As Exception
                 ErrMsg(ex)
                 Return ""
@@ -689,7 +662,7 @@ Public Class TimeProperties : Inherits Component
         End Get
         Set(ByVal Value As String)
             If Environment.OSVersion.Platform <> PlatformID.Win32NT Then Exit Property
-            Dim i As Integer = SetWindowText(_TextBox.Handle, Value)
+            SetWindowText(_TextBox.Handle, Value)
         End Set
     End Property
 
