@@ -3,7 +3,8 @@ Imports System.Design
 Imports System.Windows.Forms.Design
 
 ''' <summary>
-''' Has no overrides and uses base ControlDesigner behaviour through the Designer attribute.
+''' The designer that DropDownButton's Designer attribute names; its ActionLists and Verbs are in
+''' DropDownButtonDesigner.ActionListsAndVerbs.vb.
 ''' </summary>
 Partial Public Class DropDownButtonDesigner
     Inherits ControlDesigner
