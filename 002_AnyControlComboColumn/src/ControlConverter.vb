@@ -449,7 +449,7 @@ Public Class ControlConverter
     End Function
 
     ''' <summary>
-    ''' SimpleSampleRealize
+    ''' Creates a control from the text that ConvertTo writes.
     ''' </summary>
     ''' <param name="value">format :"TypeName@AssemblyName@Key1:Value1,Key2"</param>
     Public Overrides Function ConvertFrom(ByVal context As System.ComponentModel.ITypeDescriptorContext, ByVal culture As System.Globalization.CultureInfo, ByVal value As Object) As Object
@@ -868,9 +868,7 @@ Public Class ControlConverter
             If destinationType Is GetType(String) AndAlso _
                 Not value Is Nothing AndAlso _
                 GetType(Control).IsAssignableFrom(value.GetType) Then
-                Dim c As IDictionary
-                c = PropertyValue(value)
-                Return CollectionString(c)
+                Return CollectionString(PropertyValue(value))
             End If
             Return MyBase.ConvertTo(context, culture, value, destinationType)
         Catch ex As Exception
@@ -881,7 +879,7 @@ Public Class ControlConverter
 
 #End Region '====convert From/To String====
 
-#Region "Get/Set Property Control.Font애ribute Text/Value"
+#Region "Get/Set Property Text/Value by Name"
 
     Overloads Shared Property PropertyValue( _
                     ByVal Component As Object, _
@@ -976,9 +974,7 @@ Public Class ControlConverter
                Source Is Target OrElse Not Source.GetType Is Target.GetType Then
                 Return
             End If
-            Dim propertyValues As System.Collections.IDictionary
-            propertyValues = PropertyValue(Source)
-            PropertyValue(Target) = propertyValues
+            PropertyValue(Target) = PropertyValue(Source)
 
         Catch ex As Exception
             _ErrMsg.ErrMsg(ex)

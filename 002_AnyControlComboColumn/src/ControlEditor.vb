@@ -22,7 +22,7 @@ Friend Class ControlEditor
             ' Shared by every scan below, so an assembly already listed from the explicit load is
             ' not listed again.
             Dim AssembliesList As New System.Collections.Specialized.StringCollection
-            Dim aws As System.Reflection.Assembly = Reflection.Assembly.Load("System.Windows.Forms, Version=2.0.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089")
+            Dim aws As System.Reflection.Assembly = Reflection.Assembly.Load(ControlConverter.WinFormsAssemblyName)
             Dim aControls As New List(Of String)
             If Not aws Is Nothing Then
                 aControls.AddRange(AssemblyControlsNames(aws, AssembliesList))
@@ -37,7 +37,7 @@ Friend Class ControlEditor
                 Select Case l
                     ' Option Compare Text makes these matches case-insensitive. Assemblies with
                     ' these prefixes are skipped.
-                    Case "Microsoft", "System", "mscorlib", "System", "vshost-clr2", "Accessibility"
+                    Case "Microsoft", "System", "mscorlib", "vshost-clr2", "Accessibility"
                     Case Else
                         aControls.AddRange(AssemblyControlsNames(aws, AssembliesList))
                 End Select

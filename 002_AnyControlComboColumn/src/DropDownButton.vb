@@ -233,7 +233,7 @@ Public Class DropDownButton
 			' display area.
 			If _DropDownControl Is Nothing OrElse Host Is Nothing OrElse
 				_DisplayArea Is Nothing Then Return
-			Dim size As System.Windows.Forms.ToolStripDropDownDirection = ToolStripDropDownDirection.BelowRight
+			Dim direction As System.Windows.Forms.ToolStripDropDownDirection = ToolStripDropDownDirection.BelowRight
 			Dim loc As Point
 			' loc is relative to the display area. For a 100×20 area: Down (the default) gives
 			' (0,21), just under the bottom edge; Right gives (100,10); Left gives (0,10); Up
@@ -241,18 +241,18 @@ Public Class DropDownButton
 			Select Case Me.DropDownDirection
 				Case ArrowDirection.Up
 					loc = New Point(0, 0)
-					size = ToolStripDropDownDirection.AboveRight
+					direction = ToolStripDropDownDirection.AboveRight
 				Case ArrowDirection.Right
 					loc = New Point(_DisplayArea.Width, _DisplayArea.Height \ 2)
-					size = ToolStripDropDownDirection.Right
+					direction = ToolStripDropDownDirection.Right
 				Case ArrowDirection.Left
 					loc = New Point(0, _DisplayArea.Height \ 2)
-					size = ToolStripDropDownDirection.Left
+					direction = ToolStripDropDownDirection.Left
 				Case Else
 					loc = New Point(0, _DisplayArea.Height + 1)
-					size = ToolStripDropDownDirection.BelowRight
+					direction = ToolStripDropDownDirection.BelowRight
 			End Select
-			Me.Popup.Show(_DisplayArea, loc, size)
+			Me.Popup.Show(_DisplayArea, loc, direction)
 			' Rows are sized after Show because this mode measures only the rows currently
 			' displayed.
 			If GetType(DataGridView).IsAssignableFrom(_DropDownControl.GetType) Then
@@ -445,10 +445,8 @@ Public Class DropDownButton
 			' nothing more to close.
 			Me.Popup.Close()
 			If Popup.Items.Count = 0 Then Return
-			Dim b As Boolean = Popup.Items(0).Visible
-			If b Then Popup.Close(ToolStripDropDownCloseReason.ItemClicked)
-			b = Popup.Items(0).Visible
-			If b Then Stop
+			If Popup.Items(0).Visible Then Popup.Close(ToolStripDropDownCloseReason.ItemClicked)
+			If Popup.Items(0).Visible Then Stop
 		Catch ex As Exception
 			ErrMsg(ex)
 		End Try

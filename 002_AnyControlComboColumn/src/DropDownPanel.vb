@@ -88,8 +88,7 @@ Public Class DropDownPanel
     ''' </summary>
     Protected Overrides ReadOnly Property DefaultMargin As System.Windows.Forms.Padding
         Get
-            Dim backValue = New Padding(0, 1, 0, 1)
-            Return backValue
+            Return New Padding(0, 1, 0, 1)
         End Get
     End Property
     ''' <summary>

@@ -90,7 +90,7 @@ Public Class EditingControl
     Public Property ValuePropertyName() As String = "Text"
 
     ''' <summary>
-    ''' Property name of the control holding the "has?value" flag (Changing Control Property Values to Match Nullable Data Types)
+    ''' Property name of the control holding the "has value" flag (Changing Control Property Values to Match Nullable Data Types)
     ''' </summary>
     <DefaultValue("")> _
     Public Property HasValuePropertyName() As String = ""
@@ -114,7 +114,6 @@ Public Class EditingControl
                 ' the new control. Assigning Nothing fails on the next line, and the error goes to
                 ' ErrMsg.
                 _Control = value
-                _Control.Margin = Padding.Empty
                 _Control.Margin = Padding.Empty
                 MyBase.Padding = Padding.Empty
                 Margin = Padding.Empty
@@ -190,7 +189,7 @@ Public Class EditingControl
                 If ValuePropertyName = "Text" Then Return Text
 
                 '--------------------------------------
-                ' Retrieve the TPropertyDescriptor for the TValuePropertyName property (ex.: ".AutoValue", ".Value, etc")
+                ' Retrieve the PropertyDescriptor for the ValuePropertyName property (ex.: ".AutoValue", ".Value, etc")
                 Dim controlProperties As PropertyDescriptorCollection = TypeDescriptor.GetProperties(_Control.GetType)
                 ' Lookup ignores case, so "value" also finds a property named Value.
                 Dim controlValueProp As PropertyDescriptor = controlProperties.Find(ValuePropertyName, True)
@@ -249,12 +248,12 @@ Public Class EditingControl
                 End If
 
                 '--------------------------------------
-                ' Retrieve the TPropertyDescriptor for the TValuePropertyName property (ex.: ".AutoValue", ".Value, etc")
+                ' Retrieve the PropertyDescriptor for the ValuePropertyName property (ex.: ".AutoValue", ".Value, etc")
                 Dim controlProperties As PropertyDescriptorCollection = TypeDescriptor.GetProperties(_Control.GetType)
                 Dim controlValueProp As PropertyDescriptor = controlProperties.Find(ValuePropertyName, True)
 
                 '--------------------------------------
-                ' Get a converter to/from the control (passing it by the TPropertyDescriptor.Converter)
+                ' Get a converter to/from the control (passing it by the PropertyDescriptor.Converter)
                 If (value IsNot Nothing) AndAlso (value.GetType Is GetType(String)) AndAlso (controlValueProp IsNot Nothing) AndAlso (controlValueProp.Converter IsNot Nothing) Then
                     ' Only string input is converted, e.g. "12" to Int32 for a numeric Value
                     ' property. Other types go to SetValue unchanged, so they must already match

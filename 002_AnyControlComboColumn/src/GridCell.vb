@@ -35,9 +35,8 @@ Public Class GridCell
         Try
             Dim s = OwningColumn.PaintFormattedValue(value, formattedValue)
 
-            ' lfStyle draws right to left. rfStyle uses the default left-to-right layout.
-            Static lfStyle As New StringFormat(StringFormatFlags.DirectionRightToLeft)
-            Static rfStyle As New StringFormat()
+            Static rightToLeftFormat As New StringFormat(StringFormatFlags.DirectionRightToLeft)
+            Static leftToRightFormat As New StringFormat()
 
             ' Computed on every paint, so a later change of the control's or the grid's direction
             ' shows.
@@ -93,9 +92,9 @@ Public Class GridCell
 
             Select Case frl
                 Case Windows.Forms.RightToLeft.No
-                    graphics.DrawString(s, f, d, r, rfStyle)
+                    graphics.DrawString(s, f, d, r, leftToRightFormat)
                 Case Windows.Forms.RightToLeft.Yes
-                    graphics.DrawString(s, f, d, r, lfStyle)
+                    graphics.DrawString(s, f, d, r, rightToLeftFormat)
             End Select
             d.Dispose()
         Catch ex As Exception
@@ -126,33 +125,32 @@ Public Class GridCell
             ' Mono's text box cell puts its own text box in as the grid's editing control, so
             ' there only the EditingControl made from EditType is kept.
             If Type.GetType("Mono.Runtime") Is Nothing Then MyBase.InitializeEditingControl(rowIndex, initialFormattedValue, dataGridViewCellStyle)
-            Dim dataGridViewVDc As EditingControl = DataGridView.EditingControl
-            Dim OwningColumn1 As GridColumn = OwningColumn
+            Dim gridEditingControl As EditingControl = DataGridView.EditingControl
             ' Reading Control while it is unset triggers GridColumn's one-time message. A plain
             ' TextBox is then used.
-            If OwningColumn1.Control Is Nothing Then
-                OwningColumn1.Control = New TextBox
+            If OwningColumn.Control Is Nothing Then
+                OwningColumn.Control = New TextBox
             End If
-            dataGridViewVDc.ValuePropertyName = Me.OwningColumn.ValuePropertyName
-            dataGridViewVDc.HasValuePropertyName = Me.OwningColumn.HasValuePropertyName
+            gridEditingControl.ValuePropertyName = Me.OwningColumn.ValuePropertyName
+            gridEditingControl.HasValuePropertyName = Me.OwningColumn.HasValuePropertyName
             Dim v = OwningColumn.EditingControlFormattedValue(Value, FormattedValue)
-            If dataGridViewVDc.Control Is Nothing OrElse dataGridViewVDc.Control.GetType Is OwningColumn.Control.GetType = False Then
-                dataGridViewVDc.Control = ControlConverter.Clone(OwningColumn.Control)
+            If gridEditingControl.Control Is Nothing OrElse gridEditingControl.Control.GetType Is OwningColumn.Control.GetType = False Then
+                gridEditingControl.Control = ControlConverter.Clone(OwningColumn.Control)
             Else
-                ControlConverter.Copy(OwningColumn.Control, dataGridViewVDc.Control)
+                ControlConverter.Copy(OwningColumn.Control, gridEditingControl.Control)
             End If
             ' Prepared before any value is assigned, so the value set below is the one left in the
             ' control.
-            CType(dataGridViewVDc, System.Windows.Forms.IDataGridViewEditingControl).PrepareEditingControlForEdit(False)
+            CType(gridEditingControl, System.Windows.Forms.IDataGridViewEditingControl).PrepareEditingControlForEdit(False)
             ' A DBNull cell (whose formatted value is the style's NullValue) or a Nothing or DBNull
             ' value sets the HasValue property to False instead of assigning a value. With no
             ' HasValuePropertyName, nothing is assigned.
             If IsDBNull(Value) OrElse IsDBNull(v) OrElse v Is Nothing Then
                 If Not String.IsNullOrEmpty(OwningColumn.HasValuePropertyName) Then
-                    ControlConverter.PropertyValue(dataGridViewVDc.Control, OwningColumn.HasValuePropertyName, Nothing) = False
+                    ControlConverter.PropertyValue(gridEditingControl.Control, OwningColumn.HasValuePropertyName, Nothing) = False
                 End If
             ElseIf v IsNot Nothing Then
-                dataGridViewVDc.EditingControlFormattedValue = v
+                gridEditingControl.EditingControlFormattedValue = v
             End If
         Catch ex As Exception
             ErrMsg(ex)

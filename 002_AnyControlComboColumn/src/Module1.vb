@@ -13,24 +13,23 @@ Public Module Module1
     Function Serialize(Value As Object) As String
         Try
             If Value Is Nothing Then Return ""
-            Dim xz As XmlSerializer = New XmlSerializer(Value.GetType)
+            Dim serializer As XmlSerializer = New XmlSerializer(Value.GetType)
             Dim ms As New MemoryStream
-            xz.Serialize(ms, Value)
-            Dim b As String = System.Text.Encoding.UTF8.GetString(ms.ToArray())
+            serializer.Serialize(ms, Value)
+            Dim xmlText As String = System.Text.Encoding.UTF8.GetString(ms.ToArray())
 
             ' Adds encoding="utf-8" to a bare declaration. A declaration that already names an
             ' encoding is left unchanged.
-            b = b.Replace("<?xml version=""1.0""?>", "<?xml version=""1.0"" encoding=""utf-8""?>")
+            xmlText = xmlText.Replace("<?xml version=""1.0""?>", "<?xml version=""1.0"" encoding=""utf-8""?>")
 
-            ms = New MemoryStream(System.Text.Encoding.UTF8.GetBytes(b))
-            b = System.Text.Encoding.UTF8.GetString(ms.ToArray())
+            ms = New MemoryStream(System.Text.Encoding.UTF8.GetBytes(xmlText))
             Try
 
-                Dim ob = xz.Deserialize(ms)
+                serializer.Deserialize(ms)
             Catch ex As Exception
                 Return ""
             End Try
-            Return b
+            Return xmlText
         Catch ex As Exception
             Return ""
         End Try

@@ -5,42 +5,42 @@ Module _ErrMsg
   Public Sub ErrMsg(sMsg As String, Optional bShow As Boolean = False, Optional LogFileName As String = "", Optional LogOnce As Boolean = False)
     ' Errors while logging or showing are ignored, so this sub never raises to its caller.
     On Error Resume Next '20150807
-    Static fn As String
-    Static sl As New List(Of String)
+    Static LogFileFullName As String
+    Static alreadyDoneList As New List(Of String)
     LogFileName = LogFileName.Trim
 
     ' With LogOnce, messages starting with "<" are logged every time; all others are logged only
     ' the first time per process.
     If Left(sMsg, 1) = "<" AndAlso LogOnce Then
     Else
-      If sl.Contains(sMsg) Then
+      If alreadyDoneList.Contains(sMsg) Then
         Exit Sub
       End If
-      sl.Add(sMsg)
+      alreadyDoneList.Add(sMsg)
     End If
 
     Dim f = FreeFile()
     If Not IO.Directory.Exists("C:\Temp") Then MkDir("C:\Temp")
 
-    Dim ec As String
+    Dim newLogFileFullName As String
     If LogFileName = "" Then
-      ec = "C:\Temp\Errors.txt"
+      newLogFileFullName = "C:\Temp\Errors.txt"
     Else
-      ec = "C:\Temp\" & LogFileName & ".txt"
+      newLogFileFullName = "C:\Temp\" & LogFileName & ".txt"
     End If
 
-    If fn <> ec Then
-      If FileLen(ec) > 102400 Then
-        Kill(ec)
+    If LogFileFullName <> newLogFileFullName Then
+      If FileLen(newLogFileFullName) > 102400 Then
+        Kill(newLogFileFullName)
       End If
-      FileOpen(f, ec, OpenMode.Append, OpenAccess.Write)
+      FileOpen(f, newLogFileFullName, OpenMode.Append, OpenAccess.Write)
       Print(f, vbCrLf & vbCrLf & "Date: " & Now.ToString("yyyy/MM/dd HH:mm:ss") & vbCrLf)
       FileClose(f)
-      fn = ec
+      LogFileFullName = newLogFileFullName
     End If
 
     f = FreeFile()
-    FileOpen(f, fn, OpenMode.Append, OpenAccess.Write)
+    FileOpen(f, LogFileFullName, OpenMode.Append, OpenAccess.Write)
     Print(f, vbCrLf & vbCrLf & "Date: " & Now.ToString("yyyy/MM/dd HH:mm:ss") & vbCrLf)
     Print(f, sMsg)
     FileClose(f)
